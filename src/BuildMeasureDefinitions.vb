@@ -924,14 +924,8 @@ Public Class BuildMeasureDefinitions
             ' Any non-null, non-empty smoking habit counts as recorded here, whatever its value.
             .Sql &= " and exists (select PATIENT_S_A_HABIT.PATIENT_ID from PATIENT_S_A_HABIT " _
                 + "where patient.patient_id = PATIENT_S_A_HABIT.PATIENT_ID and (PATIENT_SMOKING_HABIT is not null and PATIENT_SMOKING_HABIT <> '') )"
-            .SqlPatientList = "select PATIENT_LNAME,PATIENT_FNAME,PATIENT_DOB from patient where PATIENT_ACTIVE = '1' and " _
-                + "(PATIENT_EXCLUDE_CLIN_SEARCH is null or PATIENT_EXCLUDE_CLIN_SEARCH = '0') and " _
-                + " exists (select MEDICAL_HISTORY.PATIENT_ID from MEDICAL_HISTORY " _
-                + "where PATIENT.PATIENT_ID = MEDICAL_HISTORY.PATIENT_ID " _
-                + "and MED_CODE " + ListNameFromEnum(CondListNames.DIABETIC) + ") "
-            .SqlPatientList &= " and exists (select PATIENT_S_A_HABIT.PATIENT_ID from PATIENT_S_A_HABIT " _
-                + "where patient.patient_id = PATIENT_S_A_HABIT.PATIENT_ID and (PATIENT_SMOKING_HABIT = 'NEVER SMOKED'" _
-                + " or PATIENT_SMOKING_HABIT = 'EX-SMOKER') )"
+            ' The list takes the count's own conditions, so that it lists exactly the patients counted.
+            .SqlPatientList = .Sql.Replace("select count(*) from patient", "select PATIENT_LNAME,PATIENT_FNAME,PATIENT_DOB from patient")
             .DisplayPercentage = True
             .PercentOf = MeasureType.TotalDiabetic
         End With
