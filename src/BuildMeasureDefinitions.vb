@@ -136,11 +136,11 @@ Public Class BuildMeasureDefinitions
                 + "and MED_CODE " + ListNameFromEnum(CondListNames.CHD) + ") "
             ' The parentheses here are split across several appends. This line opens the outer
             ' "and (" group, the "or (" two appends down opens an inner group, and the two " )"
-            ' appends close the inner group and then the outer one. The resulting logic is LDL < 2
+            ' appends close the inner group and then the outer one. The resulting logic is LDL <= 2
             ' OR (cholesterol < 4 AND no LDL in the window). Reordering or dropping one of these
             ' appends changes the AND/OR precedence, or leaves the query unbalanced.
             .Sql &= " and (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
-                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 2)"
+                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 <= 2)"
             .Sql &= " or (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
                 + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'CHOLESTROL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 4)"
             ' Only LDL rows dated inside the one-year window block the cholesterol fallback. An
@@ -160,7 +160,7 @@ Public Class BuildMeasureDefinitions
             ' The patient list repeats the same grouped LDL/cholesterol logic, so it lists exactly
             ' the patients the count query counts. Any change must be made in both strings.
             .SqlPatientList &= " and (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
-                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 2)"
+                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 <= 2)"
             .SqlPatientList &= " or (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
                 + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'CHOLESTROL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 4)"
             .SqlPatientList &= " and not exists (select patient_measurements.PATIENT_ID from patient_measurements " _
@@ -363,7 +363,7 @@ Public Class BuildMeasureDefinitions
             ' This uses the same LDL-or-cholesterol grouping as the CHD measure. Here too the two
             ' trailing " )" appends close the inner and then the outer group.
             .Sql &= " and (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
-                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 2)"
+                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 <= 2)"
             .Sql &= " or (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
                 + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'CHOLESTROL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 4)"
             .Sql &= " and not exists (select patient_measurements.PATIENT_ID from patient_measurements " _
@@ -376,7 +376,7 @@ Public Class BuildMeasureDefinitions
                 + "where PATIENT.PATIENT_ID = MEDICAL_HISTORY.PATIENT_ID " _
                 + "and MED_CODE " + ListNameFromEnum(CondListNames.DIABETIC) + ") "
             .SqlPatientList &= " and (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
-                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 2)"
+                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 <= 2)"
             .SqlPatientList &= " or (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
                 + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'CHOLESTROL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 4)"
             .SqlPatientList &= " and not exists (select patient_measurements.PATIENT_ID from patient_measurements " _
@@ -825,7 +825,7 @@ Public Class BuildMeasureDefinitions
             .Sql &= " and exists (select patient_measurements.PATIENT_ID from patient_measurements " _
                 + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'HBA1C' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 <= 7)"
             .Sql &= " and (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
-                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 2)"
+                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 <= 2)"
             .Sql &= " or (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
                 + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'CHOLESTROL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 4)"
             .Sql &= " and not exists (select patient_measurements.PATIENT_ID from patient_measurements " _
@@ -857,7 +857,7 @@ Public Class BuildMeasureDefinitions
             .SqlPatientList &= " and exists (select patient_measurements.PATIENT_ID from patient_measurements " _
                 + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'HBA1C' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 <= 7)"
             .SqlPatientList &= " and (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
-                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 2)"
+                + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'LDL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 <= 2)"
             .SqlPatientList &= " or (exists (select patient_measurements.PATIENT_ID from patient_measurements " _
                 + "where patient.patient_id = patient_measurements.PATIENT_ID and PAT_MEA_DATE >=  '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyy\/MM\/dd") & "' and PAT_MEA_GPCODE = 'CHOLESTROL' and PAT_MEA_LAST_MEASURE = '1' and PAT_MEA_NUM1 < 4)"
             .SqlPatientList &= " and not exists (select patient_measurements.PATIENT_ID from patient_measurements " _

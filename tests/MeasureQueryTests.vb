@@ -90,7 +90,7 @@ Public Class MeasureQueryTests
     End Sub
 
     <Fact>
-    Public Sub CholLDL_TakesCholesterolOnlyWithoutAnLDLInTheYear()
+    Public Sub CholLDL_TakesLDLUpTo2AndCholesterolOnlyWithoutAnLDLInTheYear()
         db.Patient(1, "Ann", "F", "E10")
         db.Measure(1, "LDL", 1.5D, recent)
         db.Patient(2, "Bob", "M", "E10")
@@ -101,7 +101,9 @@ Public Class MeasureQueryTests
         db.Patient(4, "Dan", "M", "E10")
         db.Measure(4, "LDL", 2.5D, longAgo)
         db.Measure(4, "CHOLESTROL", 3.5D, recent)
-        db.AssertPatients(MeasureType.DIACholLDL, "Ann,Cat,Dan")
+        db.Patient(5, "Eve", "F", "E10")
+        db.Measure(5, "LDL", 2.0D, recent)
+        db.AssertPatients(MeasureType.DIACholLDL, "Ann,Cat,Dan,Eve")
     End Sub
 
     <Fact>
