@@ -1,5 +1,5 @@
 ''' <summary>
-''' This LinqAttribute can be set on fields to give them a different name.
+''' This attribute can be set on fields to give them a different name.
 ''' </summary>
 <AttributeUsage(AttributeTargets.Field)> _
 Public Class CodedValueAttribute : Inherits Attribute
